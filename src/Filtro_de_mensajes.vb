@@ -147,6 +147,58 @@ Partial Public Class FiltroDeMensajes
         tw = twain
     End Sub
 
+    'Resultado del escaneo que recibe finEscaneo
+    Public Enum TW_RESULT
+        XferDone = 0
+        Cancel = 1
+    End Enum
+
+    Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+        If m.Msg < WM_USER Then Return False
+        Return ProccesMessages(m.HWnd.ToInt32, m.Msg, m.WParam.ToInt32, m.LParam.ToInt32)
+    End Function
+
+    ''' <summary>
+    ''' Hands the message to TWAIN. True when it was TWAIN's: a finished transfer is saved as a BMP
+    ''' at rutaImagen, and a close request from the source is the user's cancel.
+    ''' </summary>
+    Public Function ProccesMessages(ByVal hWnd As Integer, ByVal message As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
+        Dim m As Message = System.Windows.Forms.Message.Create(New IntPtr(hWnd), message, New IntPtr(wParam), New IntPtr(lParam))
+        Select Case tw.PassMessage(m)
+            Case TwainLib.TwainCommand.Not
+                Return False
+            Case TwainLib.TwainCommand.TransferReady
+                Dim imagenes As ArrayList = tw.TransferPictures()
+                tw.CloseSrc()
+                If imagenes.Count > 0 Then GuardaBmp(imagenes(0))
+                EndingScan(TW_RESULT.XferDone)
+            Case TwainLib.TwainCommand.CloseRequest
+                tw.CloseSrc()
+                EndingScan(TW_RESULT.Cancel)
+        End Select
+        Return True
+    End Function
+
+    'Escribe la imagen DIB como fichero BMP y libera su memoria
+    Private Sub GuardaBmp(ByVal hImagen As IntPtr)
+        dibhand = hImagen
+        bmpptr = GlobalLock(dibhand)
+        pixptr = GetPixelInfo(bmpptr)
+        'cabecera y paleta van delante de los pixels
+        Dim cabecera As Integer = pixptr.ToInt64 - bmpptr.ToInt64
+        Dim dib(cabecera + bmi.biSizeImage - 1) As Byte
+        Runtime.InteropServices.Marshal.Copy(bmpptr, dib, 0, dib.Length)
+        'BITMAPFILEHEADER: "BM", tamaño del fichero, reservados y posición de los pixels
+        Using bw As New IO.BinaryWriter(IO.File.Create(rutaImagen))
+            bw.Write(CShort(&H4D42))
+            bw.Write(14 + dib.Length)
+            bw.Write(0)
+            bw.Write(14 + cabecera)
+            bw.Write(dib)
+        End Using
+        GlobalFree(dibhand)
+    End Sub
+
 End Class
 
 'estructura bitmap dib file format

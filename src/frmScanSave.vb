@@ -211,6 +211,7 @@ Public Class frmScanSave
 
         'Una vez seleccionado el escaner, obligamos al formulario a usar el filtro.
         'La aplicación ya sólo recibirá mensajes de windows gracias al filtro
+        Application.AddMessageFilter(filtro)
         filtro.HookForm(Me.Handle)
 
         ' With -ss the run only selects the scanner source and never acquires an image.
@@ -519,7 +520,7 @@ Public Class frmScanSave
 
         End Try
         Try
-            System.IO.File.Delete(rutaOut & ".bmp")
+            System.IO.File.Delete(rutaOut & ".BMP")
         Catch ex As Exception
 
         End Try
@@ -557,10 +558,10 @@ Public Class frmScanSave
         'Call Web Service
         Try
             ' The image goes out as Base64 of the gzip. The reply is Base64 of a gzip holding the
-            ' BMP preview, which ends up in rutaOut.bmp.
+            ' BMP preview, which ends up in rutaOut.BMP, where the callers load it.
             codigoForma64 = ws.GetFormaFromImagen(codigoImagen64, datosAdicionalesRecoger)
             System.IO.File.WriteAllBytes(rutaOut & ".gzip", Convert.FromBase64String(codigoForma64)) 'escribimos bytes de la imagen en fichero destino
-            DescomprimeImagen(rutaOut & ".gzip", rutaOut & ".bmp")
+            DescomprimeImagen(rutaOut & ".gzip", rutaOut & ".BMP")
             Try
                 System.IO.File.Delete(rutaOut & ".gzip")
             Catch ex As Exception

@@ -79,6 +79,7 @@ Partial Public Class frmSeleccionarOjo
                 imagen.Dispose()
             End If
             imagen = Image.FromFile(_rutaBackGroundImage)
+            Me.Invalidate()
         End Set
     End Property
     Private Sub btnDerecho_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDerecho.Click
@@ -236,6 +237,20 @@ Partial Public Class frmSeleccionarOjo
             pt.Y = 0
         Next
         _nextRombo = 0
+    End Sub
+
+    'Dibuja la imagen ajustada a PctBoxPreview desde la esquina superior izquierda, y los rombos encima
+    Private Sub actualizaPctb()
+        If imagen Is Nothing Then Exit Sub
+        ' The PictureBox paints what it has pending first, or that paint would wipe this drawing.
+        PctBoxPreview.Update()
+        Dim escala As Double = Math.Min(PctBoxPreview.Width / imagen.Width, PctBoxPreview.Height / imagen.Height)
+        _rectanguloQueAjusta = New Rectangle(0, 0, CInt(imagen.Width * escala), CInt(imagen.Height * escala))
+        Using g As Graphics = PctBoxPreview.CreateGraphics
+            g.Clear(PctBoxPreview.BackColor)
+            g.DrawImage(imagen, _rectanguloQueAjusta)
+        End Using
+        redibujaRombos()
     End Sub
 
     Private Sub frmSeleccionarOjo_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint

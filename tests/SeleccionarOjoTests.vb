@@ -1,0 +1,92 @@
+' Job 6: the eye picker's rules, on the form as the program shows it.
+Public Class SeleccionarOjoTests
+    Private Function Pagina(ByVal ancho As Integer, ByVal alto As Integer) As String
+        Dim ruta = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".adaptada.jpg")
+        Using bmp As New Bitmap(ancho, alto)
+            bmp.Save(ruta, Imaging.ImageFormat.Jpeg)
+        End Using
+        Return ruta
+    End Function
+
+    Private Function Muestra(ParamArray paginas() As String) As frmSeleccionarOjo
+        Dim frm As New frmSeleccionarOjo
+        frm.matrizImagenes = paginas
+        frm.Show()
+        Application.DoEvents()
+        frm.Refresh()
+        Return frm
+    End Function
+
+    ''' <summary>Clicks the preview at a percentage of a 2:1 page fitted into it.</summary>
+    Private Sub Clic(ByVal frm As frmSeleccionarOjo, ByVal porcX As Double, ByVal porcY As Double)
+        Dim ancho = Math.Min(frm.PctBoxPreview.Width, 2 * frm.PctBoxPreview.Height)
+        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+            .Invoke(frm.PctBoxPreview, {New MouseEventArgs(MouseButtons.Left, 1, CInt(ancho * porcX / 100), CInt(ancho / 2 * porcY / 100), 0)})
+    End Sub
+
+    Private Sub AssertPunto(ByVal porcX As Double, ByVal porcY As Double, ByVal punto As PointF)
+        Assert.InRange(punto.X, porcX - 0.5, porcX + 0.5)
+        Assert.InRange(punto.Y, porcY - 0.5, porcY + 0.5)
+    End Sub
+
+    <Fact>
+    Public Sub LasPaginasAvanzanEnCirculoYNoRetrocedenDeLaPrimera()
+        Dim uno = Pagina(40, 30), dos = Pagina(40, 30)
+        Using frm = Muestra(uno, dos)
+            frm.btnMenos.PerformClick()
+            Assert.Equal(uno, frm.ficheroSeleccionado)
+            frm.btnMas.PerformClick()
+            Assert.Equal(dos, frm.ficheroSeleccionado)
+            Assert.Equal("002 / 002", frm.lblCantidad.Text)
+            frm.btnMas.PerformClick()
+            Assert.Equal(uno, frm.ficheroSeleccionado)
+            Assert.Equal("001 / 002", frm.lblCantidad.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LosBotonesDelOjoLoEligen()
+        Using frm = Muestra(Pagina(40, 30))
+            frm.btnIzquierdo.PerformClick()
+            Assert.Equal("I", frm.ojo)
+        End Using
+        Using frm = Muestra(Pagina(40, 30))
+            frm.btnDerecho.PerformClick()
+            Assert.Equal("D", frm.ojo)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LosRombosSeGuardanEnPorcentajeDelRectanguloAjustadoYElQuintoSustituyeAlPrimero()
+        Using frm = Muestra(Pagina(200, 100))
+            Clic(frm, 25, 50)
+            Assert.Null(frm.rombos)
+            frm.btnForzarRombos.PerformClick()
+            Clic(frm, 25, 50)
+            Clic(frm, 50, 50)
+            Clic(frm, 75, 50)
+            Clic(frm, 25, 90)
+            AssertPunto(25, 50, frm.rombos(0))
+            AssertPunto(25, 90, frm.rombos(3))
+            Clic(frm, 75, 90)
+            AssertPunto(75, 90, frm.rombos(0))
+            AssertPunto(50, 50, frm.rombos(1))
+
+            frm.btnBorrarRombos.PerformClick()
+            Clic(frm, 25, 50)
+            Assert.All(frm.rombos, Sub(p) Assert.Equal(PointF.Empty, p))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RotarGiraLaPaginaMostradaNoventaGrados()
+        Dim ancha = Pagina(60, 40)
+        Using frm = Muestra(ancha)
+            frm.btnRotar.PerformClick()
+            Assert.Equal(ancha, frm.ficheroSeleccionado)
+        End Using
+        Using girada = Image.FromFile(ancha)
+            Assert.Equal(New Size(40, 60), girada.Size)
+        End Using
+    End Sub
+End Class
