@@ -467,7 +467,8 @@ Public Class frmScanSave
 
         frmOjo.Text = Application.ProductVersion
         frmOjo.TopMost = True
-        frmOjo.matrizImagenes = IO.Directory.GetFiles(System.IO.Path.GetDirectoryName(origenJPGnuevo), IO.Path.GetFileName(rutaIn) & ".adaptada*")
+        ' Sorted by name, so the pages come in order whatever order the folder lists them in.
+        frmOjo.matrizImagenes = IO.Directory.GetFiles(System.IO.Path.GetDirectoryName(origenJPGnuevo), IO.Path.GetFileName(rutaIn) & ".adaptada*").OrderBy(Function(f) f).ToArray
         frmOjo.ShowDialog()
 
 

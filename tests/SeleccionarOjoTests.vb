@@ -17,11 +17,11 @@ Public Class SeleccionarOjoTests
         Return frm
     End Function
 
-    ''' <summary>Clicks the preview at a percentage of a 2:1 page fitted into it.</summary>
-    Private Sub Clic(ByVal frm As frmSeleccionarOjo, ByVal porcX As Double, ByVal porcY As Double)
-        Dim ancho = Math.Min(frm.PctBoxPreview.Width, 2 * frm.PctBoxPreview.Height)
+    ''' <summary>Clicks the preview at a percentage of a page of that width:height fitted into it.</summary>
+    Private Sub Clic(ByVal frm As frmSeleccionarOjo, ByVal proporcion As Double, ByVal porcX As Double, ByVal porcY As Double)
+        Dim ancho = Math.Min(frm.PctBoxPreview.Width, proporcion * frm.PctBoxPreview.Height)
         GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-            .Invoke(frm.PctBoxPreview, {New MouseEventArgs(MouseButtons.Left, 1, CInt(ancho * porcX / 100), CInt(ancho / 2 * porcY / 100), 0)})
+            .Invoke(frm.PctBoxPreview, {New MouseEventArgs(MouseButtons.Left, 1, CInt(ancho * porcX / 100), CInt(ancho / proporcion * porcY / 100), 0)})
     End Sub
 
     Private Sub AssertPunto(ByVal porcX As Double, ByVal porcY As Double, ByVal punto As PointF)
@@ -31,13 +31,18 @@ Public Class SeleccionarOjoTests
 
     <Fact>
     Public Sub LasPaginasAvanzanEnCirculoYNoRetrocedenDeLaPrimera()
-        Dim uno = Pagina(40, 30), dos = Pagina(40, 30)
+        Dim uno = Pagina(200, 100), dos = Pagina(100, 200)
         Using frm = Muestra(uno, dos)
             frm.btnMenos.PerformClick()
             Assert.Equal(uno, frm.ficheroSeleccionado)
             frm.btnMas.PerformClick()
             Assert.Equal(dos, frm.ficheroSeleccionado)
             Assert.Equal("002 / 002", frm.lblCantidad.Text)
+            ' The page shown is the new one: points are taken on its own fitted rectangle.
+            Application.DoEvents()
+            frm.btnForzarRombos.PerformClick()
+            Clic(frm, 0.5, 50, 50)
+            AssertPunto(50, 50, frm.rombos(0))
             frm.btnMas.PerformClick()
             Assert.Equal(uno, frm.ficheroSeleccionado)
             Assert.Equal("001 / 002", frm.lblCantidad.Text)
@@ -59,21 +64,21 @@ Public Class SeleccionarOjoTests
     <Fact>
     Public Sub LosRombosSeGuardanEnPorcentajeDelRectanguloAjustadoYElQuintoSustituyeAlPrimero()
         Using frm = Muestra(Pagina(200, 100))
-            Clic(frm, 25, 50)
+            Clic(frm, 2, 25, 50)
             Assert.Null(frm.rombos)
             frm.btnForzarRombos.PerformClick()
-            Clic(frm, 25, 50)
-            Clic(frm, 50, 50)
-            Clic(frm, 75, 50)
-            Clic(frm, 25, 90)
+            Clic(frm, 2, 25, 50)
+            Clic(frm, 2, 50, 50)
+            Clic(frm, 2, 75, 50)
+            Clic(frm, 2, 25, 90)
             AssertPunto(25, 50, frm.rombos(0))
             AssertPunto(25, 90, frm.rombos(3))
-            Clic(frm, 75, 90)
+            Clic(frm, 2, 75, 90)
             AssertPunto(75, 90, frm.rombos(0))
             AssertPunto(50, 50, frm.rombos(1))
 
             frm.btnBorrarRombos.PerformClick()
-            Clic(frm, 25, 50)
+            Clic(frm, 2, 25, 50)
             Assert.All(frm.rombos, Sub(p) Assert.Equal(PointF.Empty, p))
         End Using
     End Sub

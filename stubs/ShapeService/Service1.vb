@@ -18,6 +18,7 @@ Module Service1
             Try
                 Dim peticion = XDocument.Load(contexto.Request.InputStream)
                 Dim datos = CStr(peticion.Descendants(Tempuri + "datos").FirstOrDefault())
+                Console.WriteLine("Received " & datos)
                 Dim preview = GetFormaFromImagen(CStr(peticion.Descendants(Tempuri + "imagen").Single()), datos)
                 respuesta = Text.Encoding.UTF8.GetBytes(New XElement(Soap + "Envelope", New XElement(Soap + "Body",
                     New XElement(Tempuri + "GetFormaFromImagenResponse",
