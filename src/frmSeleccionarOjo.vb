@@ -79,6 +79,7 @@ Partial Public Class frmSeleccionarOjo
                 imagen.Dispose()
             End If
             imagen = Image.FromFile(_rutaBackGroundImage)
+            ' The form's Paint draws the new image into the preview.
             Me.Invalidate()
         End Set
     End Property
