@@ -15,8 +15,10 @@ Public Class frmMostrarResultado
             Try
                 pctbPreview.BackgroundImage = Image.FromFile(_rutaBackGroundImage)
             Catch ex As Exception
-                ' A file that cannot be loaded leaves Preview reading back as an empty string.
+                ' A file that cannot be loaded leaves Preview reading back as an empty string, and
+                ' no image, since the previous one is already disposed.
                 _rutaBackGroundImage = ""
+                pctbPreview.BackgroundImage = Nothing
             End Try
         End Set
     End Property

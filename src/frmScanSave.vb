@@ -258,7 +258,7 @@ Public Class frmScanSave
                         lblMain.Text = "Getting compressed image :-)"
                         Me.Refresh()
                         'Creamos un thumbnail de la imagen y la comprimimos
-                        If GeneraImagen(rutaImagenTemporal, rutaImagenSalida, resolucion, "85") <> "" Then
+                        If GeneraImagen(rutaImagenTemporal, rutaImagenSalida, resolucion, "85") = "ImagenComprimida en GZIP" Then
                             lblMain.Text = "Finished successfully :-)"
                             Me.Refresh()
                             XMLresult.Append("<Result CodError=""0"">""Success""</Result>" & vbCrLf)
@@ -312,7 +312,7 @@ Public Class frmScanSave
         Dim magicImg As Object = Nothing
         Try
             magicImg = CreateObject("ImageMagickObject.MagickImage.1")
-            numero = magicImg.convert("-adaptive-resize", "@" & "1200000", "-quality", calidad, origen, origen & "reduc.jpg")
+            numero = magicImg.convert("-adaptive-resize", "@" & resolucion, "-quality", calidad, origen, origen & "reduc.jpg")
 
 
         Catch excep As Exception
@@ -370,18 +370,23 @@ Public Class frmScanSave
         Dim bufferTemporal(4096) As Byte
         Dim numBytesRead As Integer
         Try
+            ' A read may return fewer bytes than asked before the end; only 0 ends the data.
             Do
                 numBytesRead = gz.Read(bufferTemporal, 0, 4096)
                 If numBytesRead > 0 Then 'guardamos los numBytesRead bytes leidos en el bufferTemporal
                     fsFichero.Write(bufferTemporal, 0, numBytesRead)
                 End If
-            Loop While numBytesRead = 4096
+            Loop While numBytesRead > 0
             fsFichero.Flush()
             fsFichero.Close()
             fsFichero.Dispose()
             fs.Dispose()
         Catch ex As Exception
             Return False
+        Finally
+            gz.Dispose()
+            fs.Dispose()
+            fsFichero.Dispose()
         End Try
         Return True
     End Function
@@ -621,7 +626,7 @@ Public Class frmScanSave
             "<!ATTLIST Resultado " & vbTab & "NError NMTOKEN #REQUIRED> " & _
             "" & vbTab
 
-        Dim rd As System.Xml.XmlTextReader
+        Dim rd As System.Xml.XmlTextReader = Nothing
         Try
 
             resultValue = ""
@@ -700,6 +705,9 @@ Public Class frmScanSave
         Catch ex As Exception
             MsgBox("Error en la lectura del fichero: " & ex.Message)
             Return ""
+        Finally
+            ' Closed on every way out, or the file stays locked and its later delete fails.
+            If rd IsNot Nothing Then rd.Close()
         End Try
 
         Return cosa.ToString

@@ -73,10 +73,12 @@ Partial Public Class frmSeleccionarOjo
             Return _rutaBackGroundImage
         End Get
         Set(ByVal value As String)
-            ' The previous image is disposed before loading so its file is not left locked.
+            ' The previous image is disposed before loading so its file is not left locked. If the
+            ' load then fails, no image is drawn.
             _rutaBackGroundImage = value
             If (Not (imagen Is Nothing)) Then
                 imagen.Dispose()
+                imagen = Nothing
             End If
             imagen = Image.FromFile(_rutaBackGroundImage)
             ' The form's Paint draws the new image into the preview.
@@ -108,10 +110,10 @@ Partial Public Class frmSeleccionarOjo
         Try
             SaveFileDialog1.AddExtension = True
             SaveFileDialog1.DefaultExt = ".jpg"
-            SaveFileDialog1.Filter = "Imagen jpg|.jpg"
-            SaveFileDialog1.ShowDialog()
-            If (SaveFileDialog1.FileName <> "") Then
-                System.IO.File.Copy(_rutaBackGroundImage, SaveFileDialog1.FileName)
+            SaveFileDialog1.Filter = "Imagen jpg|*.jpg"
+            ' The dialog has already asked before an existing file is overwritten.
+            If SaveFileDialog1.ShowDialog() = DialogResult.OK And SaveFileDialog1.FileName <> "" Then
+                System.IO.File.Copy(_rutaBackGroundImage, SaveFileDialog1.FileName, True)
             End If
         Catch ex As Exception
             MsgBox("Error al copiar la imagen" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Error :-(")
@@ -159,20 +161,21 @@ Partial Public Class frmSeleccionarOjo
             Catch ex As Exception
 
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Error grave al intentar rotar la imagen:")
+                Exit Sub
             Finally
                 obj = Nothing
             End Try
             Try
                 ' Image.FromFile keeps its file locked until disposed. Loading fdest first frees
                 ' the original so it can be replaced, and loading the original again frees fdest
-                ' so it can be deleted.
+                ' so it can be deleted. On a failure the original, kept whole, is shown again.
                 Preview = fdest
-                System.IO.File.Delete(fusuorig)
-                System.IO.File.Copy(fdest, fusuorig)
+                System.IO.File.Copy(fdest, fusuorig, True)
                 Preview = fusuorig
                 System.IO.File.Delete(fdest)
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Error grave al intentar rotar la imagen:")
+                Preview = fusuorig
             End Try
             PctBoxPreview.Refresh()
             actualizaPctb()
@@ -219,7 +222,7 @@ Partial Public Class frmSeleccionarOjo
                 End If
             Next
         End If
-
+        g.Dispose()
     End Sub
 
     Private Sub PctBoxPreview_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PctBoxPreview.MouseClick

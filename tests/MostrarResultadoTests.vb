@@ -11,6 +11,10 @@ Public Class MostrarResultadoTests
         Assert.Equal(ruta, frm.Preview)
         frm.Preview = ruta & ".falta"
         Assert.Equal("", frm.Preview)
+        ' The image that the failed load replaced is gone, so painting must not reach it.
+        Using pintura As New Bitmap(frm.pctbPreview.Width, frm.pctbPreview.Height)
+            frm.pctbPreview.DrawToBitmap(pintura, frm.pctbPreview.ClientRectangle)
+        End Using
         frm.Show()
         frm.btnAceptar.PerformClick()
         Assert.True(frm.IsDisposed)

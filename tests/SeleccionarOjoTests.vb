@@ -84,6 +84,25 @@ Public Class SeleccionarOjoTests
     End Sub
 
     <Fact>
+    Public Sub GuardarImagenSustituyeElFicheroConfirmado()
+        Dim original = Pagina(60, 40), destino = Pagina(10, 10)
+        Using frm = Muestra(original)
+            ' The name of an existing file, as typed in the dialog; then Save, and OK to overwrite it.
+            frm.SaveFileDialog1.FileName = destino
+            Dim responde As New Timer With {.Interval = 300}
+            AddHandler responde.Tick, Sub()
+                                          For Each f In Application.OpenForms.OfType(Of Form).Where(Function(d) d IsNot frm).ToList()
+                                              f.BeginInvoke(New MethodInvoker(AddressOf f.AcceptButton.PerformClick))
+                                          Next
+                                      End Sub
+            responde.Start()
+            frm.Button1.PerformClick()
+            responde.Stop()
+        End Using
+        Assert.Equal(IO.File.ReadAllBytes(original), IO.File.ReadAllBytes(destino))
+    End Sub
+
+    <Fact>
     Public Sub RotarGiraLaPaginaMostradaNoventaGrados()
         Dim ancha = Pagina(60, 40)
         Using frm = Muestra(ancha)
