@@ -1,4 +1,4 @@
-' Jobs 1-2: the scan's messages through the filter. Under Mono the hook (user32) and GlobalLock
+' The scan's messages through the filter. Under Mono the hook (user32) and GlobalLock
 ' (kernel32) can't run, so only the source's close request, the user's cancel, is run here.
 Public Class FiltroDeMensajesTests
     ''' <summary>The message the TwainLib stand-in posts, its wParam the command.</summary>

@@ -1,4 +1,4 @@
-' Job 4 (-ff): an image file through ObtenerFormaDesdeFicheroImagen, the picker answered with
+' -ff: an image file through ObtenerFormaDesdeFicheroImagen, the picker answered with
 ' Izquierdo, against the shape service stand-in that the test command starts.
 ' Forms of one test must not meet another's, so tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>

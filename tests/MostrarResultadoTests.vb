@@ -1,4 +1,4 @@
-' Job 7: the result form.
+' The result form.
 Public Class MostrarResultadoTests
     <Fact>
     Public Sub LaVistaPreviaQueNoCargaQuedaVaciaYAceptarCierra()

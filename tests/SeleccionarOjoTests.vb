@@ -1,4 +1,4 @@
-' Job 6: the eye picker's rules, on the form as the program shows it.
+' The eye picker's rules, on the form as the program shows it.
 Public Class SeleccionarOjoTests
     Private Function Pagina(ByVal ancho As Integer, ByVal alto As Integer) As String
         Dim ruta = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".adaptada.jpg")
