@@ -33,7 +33,8 @@ Partial Public Class FiltroDeMensajes
         'copiado de la información de cabecera del fichero de imagen
         Runtime.InteropServices.Marshal.PtrToStructure(param, bmi)
         'tamaño de la estructura bitmap
-        bmprect.X = InlineAssignHelper(bmprect.Y, 0)
+        bmprect.X = 0
+        bmprect.Y = 0
         bmprect.Width = bmi.biWidth
         bmprect.Height = bmi.biHeight
         'información sobre el tamaño de la imagen
@@ -57,16 +58,11 @@ Partial Public Class FiltroDeMensajes
         Return CType(p, IntPtr)
     End Function
 
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-        target = value
-        Return value
-    End Function
-
     ''' <summary>
     ''' The filter is removed before finEscaneo is raised, so no more messages reach it while
     ''' handlers run.
     ''' </summary>
-    Private Shadows Sub EndingScan(ByVal resultat As Integer)
+    Private Sub EndingScan(ByVal resultat As Integer)
         Application.RemoveMessageFilter(Me)
         'Generar un evento con el resultado
         RaiseEvent finEscaneo(resultat)
