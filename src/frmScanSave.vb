@@ -599,7 +599,7 @@ Public Class frmScanSave
     Private Function leerFicheroFormaXML(ByVal ruta As String) As String
         Dim i As Integer = 0
         ' The one-element start only matters if no Muestras element sets the size.
-        Dim radiosMuestras(0) As Double, thetaMuestras(0) As Double, cosa As New System.Text.StringBuilder("THETA: R: X: Y:" & vbLf)
+        Dim radiosMuestras(0) As Double, thetaMuestras(0) As Double, tabla As New System.Text.StringBuilder("THETA: R: X: Y:" & vbLf)
         Dim x As Double, y As Double
         Dim MuestraIndexStr As String
 
@@ -658,19 +658,19 @@ Public Class frmScanSave
                             rd.Read()
 
                         Case "MUESTRAS" 'Estructura contenedora
-                            MuestraIndexStr = rd.GetAttribute("N")
+                            valorNmuestras = rd.GetAttribute("N")
                             ' The array size comes from the N attribute of Muestras, not from
                             ' NRadios. If N is missing or "0", the arrays are empty and the first
                             ' M overflows them.
-                            ReDim radiosMuestras((CInt(Val(MuestraIndexStr))) - 1)
-                            ReDim thetaMuestras((CInt(Val(MuestraIndexStr))) - 1)
+                            ReDim radiosMuestras((CInt(Val(valorNmuestras))) - 1)
+                            ReDim thetaMuestras((CInt(Val(valorNmuestras))) - 1)
                         Case "M"
-                            valorNmuestras = rd.GetAttribute("i")
+                            MuestraIndexStr = rd.GetAttribute("i")
                             ' Samples must be numbered 0, 1, 2 … in document order. A gap, a
                             ' repeat or a missing "i" stops parsing and returns "". The running
                             ' count i also gives the array slot for the Angulo and Radio that
                             ' follow.
-                            If Val(valorNmuestras) <> i Then
+                            If Val(MuestraIndexStr) <> i Then
                                 MsgBox("Error en fichero XML. Posiblemente la forma no sea correcta.")
                                 Return ""
                             End If
@@ -696,7 +696,7 @@ Public Class frmScanSave
                     ' Columns are written as theta, radius, y, x, with commas turned into points
                     ' so the output uses dot decimals in any locale. For example, theta 90 and r
                     ' 25 give "90.0000 25.0000 25.0000 0.0000".
-                    cosa.Append(Replace(Format(thetaMuestras(i1), "0.0000"), ",", ".") & " " & Replace(Format(radiosMuestras(i1), "0.0000"), ",", ".") & " " & Replace(Format(y, "0.0000"), ",", ".") & " " & Replace(Format(x, "0.0000"), ",", ".") & vbLf)
+                    tabla.Append(Replace(Format(thetaMuestras(i1), "0.0000"), ",", ".") & " " & Replace(Format(radiosMuestras(i1), "0.0000"), ",", ".") & " " & Replace(Format(y, "0.0000"), ",", ".") & " " & Replace(Format(x, "0.0000"), ",", ".") & vbLf)
                 Next
             Else
                 Return ""
@@ -710,7 +710,7 @@ Public Class frmScanSave
             If rd IsNot Nothing Then rd.Close()
         End Try
 
-        Return cosa.ToString
+        Return tabla.ToString
 
     End Function
 
