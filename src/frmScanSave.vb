@@ -96,15 +96,15 @@ Public Class frmScanSave
             XMLresult.Append("<params>" & vbCrLf)
             ' Values are written exactly as given, inside literal quote marks within the element
             ' text.
-            XMLresult.Append("" & vbTab & "<rt default=""" & rtDefault.ToString & """>""" & rutaImagenTemporal & """</rt>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<rs default=""" & rsDefault.ToString & """>""" & rutaImagenSalida & """</rs>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<sb default=""" & sbDefault.ToString & """>""" & SaturacionBlancos & """</sb>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<sn default=""" & snDefault.ToString & """>""" & SaturacionNegros & """</sn>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<res default=""" & resDefault.ToString & """>""" & resolucion & """</res>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<modoSAP default=""" & modoSAPDefault.ToString & """>""" & modoSAP.ToString & """</modoSAP>" & vbCrLf)
-            XMLresult.Append("" & vbTab & "<ff default=""" & modoFfDefault.ToString & """>""" & fromfile.ToString & """</ff>" & vbCrLf)
+            XMLresult.Append(vbTab & "<rt default=""" & rtDefault.ToString & """>""" & rutaImagenTemporal & """</rt>" & vbCrLf)
+            XMLresult.Append(vbTab & "<rs default=""" & rsDefault.ToString & """>""" & rutaImagenSalida & """</rs>" & vbCrLf)
+            XMLresult.Append(vbTab & "<sb default=""" & sbDefault.ToString & """>""" & SaturacionBlancos & """</sb>" & vbCrLf)
+            XMLresult.Append(vbTab & "<sn default=""" & snDefault.ToString & """>""" & SaturacionNegros & """</sn>" & vbCrLf)
+            XMLresult.Append(vbTab & "<res default=""" & resDefault.ToString & """>""" & resolucion & """</res>" & vbCrLf)
+            XMLresult.Append(vbTab & "<modoSAP default=""" & modoSAPDefault.ToString & """>""" & modoSAP.ToString & """</modoSAP>" & vbCrLf)
+            XMLresult.Append(vbTab & "<ff default=""" & modoFfDefault.ToString & """>""" & fromfile.ToString & """</ff>" & vbCrLf)
             If Trim(forzadoOjo) <> "" Then
-                XMLresult.Append("" & vbTab & "<PosicionLente>""" & forzadoOjo & """</PosicionLente>" & vbCrLf)
+                XMLresult.Append(vbTab & "<PosicionLente>""" & forzadoOjo & """</PosicionLente>" & vbCrLf)
             End If
             XMLresult.Append("</params>" & vbCrLf)
         Catch
@@ -448,11 +448,11 @@ Public Class frmScanSave
                 ' -density comes before the input file so that it applies when the PDF is
                 ' rasterised. "@1200000" caps the area at about 1.2 million pixels and keeps the
                 ' aspect ratio. For example, 3000x2000 becomes about 1342x894.
-                codigoImagen = magicImg.convert("-adaptive-resize", "@" & "1200000", "-density", 300, "-quality", 85, origenTemporalPDF, origenJPGnuevo)
+                codigoImagen = magicImg.convert("-adaptive-resize", "@1200000", "-density", 300, "-quality", 85, origenTemporalPDF, origenJPGnuevo)
             ElseIf UCase(System.IO.Path.GetExtension(rutaIn)) = ".TIF" Then
-                codigoImagen = magicImg.convert("-adaptive-resize", "@" & "1200000", "-quality", 85, rutaIn, origenJPGnuevo)
+                codigoImagen = magicImg.convert("-adaptive-resize", "@1200000", "-quality", 85, rutaIn, origenJPGnuevo)
             Else
-                codigoImagen = magicImg.convert("-adaptive-resize", "@" & "1200000", "-quality", 85, rutaIn, origenJPGnuevo)
+                codigoImagen = magicImg.convert("-adaptive-resize", "@1200000", "-quality", 85, rutaIn, origenJPGnuevo)
             End If
 
 
@@ -624,7 +624,7 @@ Public Class frmScanSave
             "<!ATTLIST FicherosSalida " & vbTab & "default NMTOKEN #REQUIRED> " & _
             "<!ATTLIST NRadios " & vbTab & "default NMTOKEN #REQUIRED> " & _
             "<!ATTLIST Resultado " & vbTab & "NError NMTOKEN #REQUIRED> " & _
-            "" & vbTab
+            vbTab
 
         Dim rd As System.Xml.XmlTextReader = Nothing
         Try
@@ -662,8 +662,8 @@ Public Class frmScanSave
                             ' The array size comes from the N attribute of Muestras, not from
                             ' NRadios. If N is missing or "0", the arrays are empty and the first
                             ' M overflows them.
-                            ReDim radiosMuestras((CInt(Val(valorNmuestras))) - 1)
-                            ReDim thetaMuestras((CInt(Val(valorNmuestras))) - 1)
+                            ReDim radiosMuestras(CInt(Val(valorNmuestras)) - 1)
+                            ReDim thetaMuestras(CInt(Val(valorNmuestras)) - 1)
                         Case "M"
                             MuestraIndexStr = rd.GetAttribute("i")
                             ' Samples must be numbered 0, 1, 2 … in document order. A gap, a
@@ -679,10 +679,10 @@ Public Class frmScanSave
                             rd.Read()
                             ' Angulo and Radio land in slot i - 1, so each must come after its own
                             ' M element. One before any M indexes slot -1 and goes to the Catch.
-                            thetaMuestras(i - 1) = CDbl(Val(rd.Value))
+                            thetaMuestras(i - 1) = Val(rd.Value)
                         Case "RADIO"
                             rd.Read()
-                            radiosMuestras(i - 1) = CDbl(Val(rd.Value))
+                            radiosMuestras(i - 1) = Val(rd.Value)
                     End Select
 
                 End If
