@@ -117,10 +117,6 @@ Public Class frmScanSave
 
             'Procedimiento de obtención de imagen del fichero de disco duro y generación de fichero
             With OpenFileDialog1
-                Try
-
-                Catch
-                End Try
                 .FileName = ""
                 .Filter = "Frame shape files (*.bmp;*.jpg;*.png;*.pdf;*.tif)|*.bmp;*.jpg;*.png;*.pdf;*.tif"
 
@@ -292,8 +288,6 @@ Public Class frmScanSave
                     XMLresult.Append("</ScanSend>" & vbCrLf)
                     IO.File.WriteAllText(rutaXMLSalida, XMLresult.ToString, System.Text.Encoding.ASCII)
                     Me.Close()
-                Else
-
                 End If
 
 
@@ -398,7 +392,6 @@ Public Class frmScanSave
     Public Sub ObtenerFormaDesdeFicheroImagen(ByVal rutaIn As String, ByVal rutaOut As String)
         Dim codigoImagen As String = ""
         Dim codigoImagen64 As String = ""
-        Dim mylog As String = Format(Now, "yyyyMMddhhmmss")
 
         Dim codigoForma64 As String = ""
 
