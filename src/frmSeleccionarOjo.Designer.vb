@@ -22,12 +22,12 @@ Partial Class frmSeleccionarOjo
     'No lo modifique con el editor de código.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.Label1 = New System.Windows.Forms.Label
+        Me.lblPregunta = New System.Windows.Forms.Label
         Me.btnDerecho = New System.Windows.Forms.Button
         Me.btnIzquierdo = New System.Windows.Forms.Button
         Me.PctBoxPreview = New System.Windows.Forms.PictureBox
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.btnGuardarImagen = New System.Windows.Forms.Button
         Me.btnMas = New System.Windows.Forms.Button
         Me.btnMenos = New System.Windows.Forms.Button
         Me.lblCantidad = New System.Windows.Forms.Label
@@ -38,15 +38,15 @@ Partial Class frmSeleccionarOjo
         CType(Me.PctBoxPreview, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
-        'Label1
+        'lblPregunta
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Font = New System.Drawing.Font("Times New Roman", 26.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label1.Location = New System.Drawing.Point(24, 9)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(508, 40)
-        Me.Label1.TabIndex = 0
-        Me.Label1.Text = "¿A qué ojo corresponde la imagen?"
+        Me.lblPregunta.AutoSize = True
+        Me.lblPregunta.Font = New System.Drawing.Font("Times New Roman", 26.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblPregunta.Location = New System.Drawing.Point(24, 9)
+        Me.lblPregunta.Name = "lblPregunta"
+        Me.lblPregunta.Size = New System.Drawing.Size(508, 40)
+        Me.lblPregunta.TabIndex = 0
+        Me.lblPregunta.Text = "¿A qué ojo corresponde la imagen?"
         '
         'btnDerecho
         '
@@ -83,16 +83,16 @@ Partial Class frmSeleccionarOjo
         '
         Me.SaveFileDialog1.DefaultExt = "jpg"
         '
-        'Button1
+        'btnGuardarImagen
         '
-        Me.Button1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.btnGuardarImagen.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button1.Location = New System.Drawing.Point(299, 703)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(244, 30)
-        Me.Button1.TabIndex = 4
-        Me.Button1.Text = "Guardar Imagen"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.btnGuardarImagen.Location = New System.Drawing.Point(299, 703)
+        Me.btnGuardarImagen.Name = "btnGuardarImagen"
+        Me.btnGuardarImagen.Size = New System.Drawing.Size(244, 30)
+        Me.btnGuardarImagen.TabIndex = 4
+        Me.btnGuardarImagen.Text = "Guardar Imagen"
+        Me.btnGuardarImagen.UseVisualStyleBackColor = True
         '
         'btnMas
         '
@@ -178,11 +178,11 @@ Partial Class frmSeleccionarOjo
         Me.Controls.Add(Me.lblCantidad)
         Me.Controls.Add(Me.btnMenos)
         Me.Controls.Add(Me.btnMas)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnGuardarImagen)
         Me.Controls.Add(Me.PctBoxPreview)
         Me.Controls.Add(Me.btnIzquierdo)
         Me.Controls.Add(Me.btnDerecho)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblPregunta)
         Me.MinimumSize = New System.Drawing.Size(565, 171)
         Me.Name = "frmSeleccionarOjo"
         Me.Text = "frmSeleccionarOjo"
@@ -191,12 +191,12 @@ Partial Class frmSeleccionarOjo
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblPregunta As System.Windows.Forms.Label
     Friend WithEvents btnDerecho As System.Windows.Forms.Button
     Friend WithEvents btnIzquierdo As System.Windows.Forms.Button
     Friend WithEvents PctBoxPreview As System.Windows.Forms.PictureBox
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents btnGuardarImagen As System.Windows.Forms.Button
     Friend WithEvents btnMas As System.Windows.Forms.Button
     Friend WithEvents btnMenos As System.Windows.Forms.Button
     Friend WithEvents lblCantidad As System.Windows.Forms.Label

@@ -106,7 +106,7 @@ Partial Public Class frmSeleccionarOjo
     End Sub
 
 
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub btnGuardarImagen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnGuardarImagen.Click
         Try
             SaveFileDialog1.AddExtension = True
             SaveFileDialog1.DefaultExt = ".jpg"

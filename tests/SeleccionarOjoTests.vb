@@ -96,7 +96,7 @@ Public Class SeleccionarOjoTests
                                           Next
                                       End Sub
             responde.Start()
-            frm.Button1.PerformClick()
+            frm.btnGuardarImagen.PerformClick()
             responde.Stop()
         End Using
         Assert.Equal(IO.File.ReadAllBytes(original), IO.File.ReadAllBytes(destino))
