@@ -182,7 +182,6 @@ Partial Public Class frmSeleccionarOjo
         End If
     End Sub
     Private Sub posicionarRombo(ByVal X As Double, ByVal Y As Double)
-        Dim imagenProProceso As Bitmap = imagen.Clone
         Dim porcX, porcY As Double
         ' _rombos exists once placement is enabled, because forzarRombos allocates it before
         ' enabling.
@@ -197,7 +196,6 @@ Partial Public Class frmSeleccionarOjo
             _nextRombo = (_nextRombo + 1) Mod 4
             actualizaPctb()
         End If
-        imagenProProceso.Dispose()
     End Sub
 
     Private Sub redibujaRombos()
