@@ -2,7 +2,7 @@
 ' (kernel32) can't run, so only the source's close request, the user's cancel, is run here.
 Public Class FiltroDeMensajesTests
     ''' <summary>The message the TwainLib stand-in posts, its wParam the command.</summary>
-    Private Const WM_TWAIN As Integer = &H400 + &H100
+    Private Const WM_TWAIN As Integer = FiltroDeMensajes.WM_USER + &H100
 
     <Fact>
     Public Sub ElCierreDeLaFuenteTerminaElEscaneoComoCancelado()
