@@ -372,9 +372,6 @@ Public Class frmScanSave
                 End If
             Loop While numBytesRead > 0
             fsFichero.Flush()
-            fsFichero.Close()
-            fsFichero.Dispose()
-            fs.Dispose()
         Catch ex As Exception
             Return False
         Finally
